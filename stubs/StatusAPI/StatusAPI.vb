@@ -45,12 +45,10 @@ Namespace com.epson.pos.driver
 
         Public Function OpenMonPrinter(ByVal type As OpenType, ByVal printerName As String) As ErrorCode
             Dim dir As String = Environment.GetEnvironmentVariable("RECEIPT_PRINTER_DIR")
-            For Each name As String In PrinterSettings.InstalledPrinters
-                If name = printerName AndAlso dir <> "" AndAlso Directory.Exists(dir) Then
-                    deviceDir = dir
-                    Return ErrorCode.Success
-                End If
-            Next
+            If dir <> "" AndAlso Directory.Exists(dir) AndAlso PrinterSettings.InstalledPrinters.Cast(Of String).Contains(printerName) Then
+                deviceDir = dir
+                Return ErrorCode.Success
+            End If
             Return ErrorCode.Failure
         End Function
 
@@ -79,9 +77,8 @@ Namespace com.epson.pos.driver
             Dim status As ASB = 0
             If Directory.GetFiles(deviceDir, "job-*.ps").Length > jobsBefore Then status = ASB.PrintSuccess
             Dim stateFile As String = Path.Combine(deviceDir, "state")
-            If File.Exists(stateFile) AndAlso File.ReadAllText(stateFile).Trim() <> "" Then
-                status = status Or CType([Enum].Parse(GetType(ASB), File.ReadAllText(stateFile)), ASB)
-            End If
+            Dim state As String = If(File.Exists(stateFile), File.ReadAllText(stateFile).Trim(), "")
+            If state <> "" Then status = status Or CType([Enum].Parse(GetType(ASB), state), ASB)
             Return status
         End Function
 
