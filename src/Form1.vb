@@ -6,6 +6,11 @@ Public Class Form1
     ''' the PrintDocument.
     ''' </summary>
     Const PRINTER_NAME As String = "EPSON TM-T88V Receipt"
+    ''' <summary>
+    ''' How long cmdPrint_Click waits for a status that ends the print before the printer counts as
+    ''' not responding.
+    ''' </summary>
+    Const STATUS_TIMEOUT_SECONDS As Integer = 10
     Private m_objAPI As New StatusAPI
     Private WithEvents pdPrint As System.Drawing.Printing.PrintDocument  'Print document class.
     ''' <summary>
@@ -54,9 +59,13 @@ Public Class Form1
 
                         ' Waits on the UI thread until StatusMonitoring sets isFinish. Only a
                         ' PrintSuccess status or one of the four error bits it checks ends the
-                        ' wait. Any other status keeps it waiting with no timeout. Status
-                        ' callbacks stop before the result is shown.
+                        ' wait. When none comes within STATUS_TIMEOUT_SECONDS, the printer counts
+                        ' as not responding. Status callbacks stop before the result is shown.
+                        Dim waitTime As Stopwatch = Stopwatch.StartNew()
                         Do
+
+                            'No response in time.
+                            If Not isFinish AndAlso waitTime.Elapsed.TotalSeconds > STATUS_TIMEOUT_SECONDS Then StatusMonitoring(com.epson.pos.driver.ASB.PrsNoRes)
 
                             'Printing finished.
                             If isFinish Then
@@ -66,7 +75,7 @@ Public Class Form1
 
                             End If
 
-                        Loop Until isFinish
+                        Loop Until Threading.Volatile.Read(isFinish)
 
                         'Display printing result.
                         Call DisplayStatusMessage()
@@ -129,6 +138,9 @@ Public Class Form1
 
         End Try
 
+        'Detach CALLBACK member procedure.
+        RemoveHandler m_objAPI.StatusCallback, AddressOf StatusMonitoring
+
     End Sub
 
     Private Sub pdPrint_Print(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles pdPrint.PrintPage
@@ -171,11 +183,13 @@ Public Class Form1
         ' The total line is placed relative to the underline row rather than on the 25 + n rows.
         lineY = 25 + (heightValue * 19)
 
+        fntStd.Dispose()
         fntStd = New System.Drawing.Font("MingLiU", 19, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point)
         heightValue = fntStd.GetHeight(e.Graphics) - 4
         lineY = lineY + heightValue
         e.Graphics.DrawString("Total     $210.00", fntStd, System.Drawing.Brushes.Black, 9, lineY)
 
+        fntStd.Dispose()
         fntStd = New System.Drawing.Font("Lucida Console", 8, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point)
         ' No 4 is subtracted here, so the last two rows use the full line height.
         heightValue = fntStd.GetHeight(e.Graphics)
@@ -184,6 +198,7 @@ Public Class Form1
         lineY = lineY + heightValue
         ' Raised by 2 points relative to the payment row spacing.
         e.Graphics.DrawString("Change                      $40.00", fntStd, System.Drawing.Brushes.Black, 10, lineY - 2)
+        fntStd.Dispose()
 
 
         ' The receipt always fits on a single page.
@@ -205,7 +220,7 @@ Public Class Form1
             printStatus = dwStatus
 
             'Finished printing.
-            isFinish = True
+            Threading.Volatile.Write(isFinish, True)
 
             'NG
         ElseIf CBool(dwStatus And com.epson.pos.driver.ASB.PrsNoRes) Or _
@@ -216,11 +231,11 @@ Public Class Form1
             ' Stored before isFinish is set, for the same reason as the success branch.
             printStatus = dwStatus
 
-            'Finished printing.
-            isFinish = True
-
             'Indicates error occurrence.
             cancelErr = True
+
+            'Finished printing.
+            Threading.Volatile.Write(isFinish, True)
 
         End If
 

@@ -79,6 +79,20 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
+    Public Sub PrintOnPrinterThatReportsNoStatusEndsAsNoResponse()
+        ' The status library watches a folder that no job reaches, so no status ends the wait.
+        Dim silentDir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
+        Environment.SetEnvironmentVariable("RECEIPT_PRINTER_DIR", silentDir)
+        Try
+            Assert.Equal({"No response."}, PressPrint(""))
+        Finally
+            Environment.SetEnvironmentVariable("RECEIPT_PRINTER_DIR", deviceDir)
+        End Try
+        Assert.Equal({"CancelError"}, File.ReadAllLines(Path.Combine(silentDir, "device.log")))
+        Directory.Delete(silentDir, True)
+    End Sub
+
+    <Fact>
     Public Sub PrintSuccessBesideAnErrorBitCountsAsSuccess()
         Assert.Equal({"Printing complete."}, PressPrint("PrintSuccess, PrsCoverOpen"))
         Assert.Equal({"OpenDrawer Drawer1 Pulse_100ms"}, DeviceLog())
