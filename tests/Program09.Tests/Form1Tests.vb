@@ -17,11 +17,13 @@ Public Class Form1Tests
 
     ''' <summary>
     ''' Puts the device in the given state (ASB names), presses Print on a new Form1 and returns
-    ''' the messages it showed, each closed with OK.
+    ''' the messages it showed, each closed with OK. The status library watches monitorDir
+    ''' (RECEIPT_PRINTER_DIR) in place of the device folder when one is given.
     ''' </summary>
-    Private Function PressPrint(ByVal state As String) As List(Of String)
+    Private Function PressPrint(ByVal state As String, Optional ByVal monitorDir As String = Nothing) As List(Of String)
         File.WriteAllText(Path.Combine(deviceDir, "state"), state)
         Dim shown As New List(Of String)
+        Environment.SetEnvironmentVariable("RECEIPT_PRINTER_DIR", If(monitorDir, deviceDir))
         Using form As New Program09.Form1, boxCloser As New Timer
             AddHandler boxCloser.Tick,
                 Sub()
@@ -38,6 +40,7 @@ Public Class Form1Tests
             form.Show()
             CType(form.Controls.Find("cmdPrint", True)(0), Button).PerformClick()
         End Using
+        Environment.SetEnvironmentVariable("RECEIPT_PRINTER_DIR", deviceDir)
         Return shown
     End Function
 
@@ -82,12 +85,7 @@ Public Class Form1Tests
     Public Sub PrintOnPrinterThatReportsNoStatusEndsAsNoResponse()
         ' The status library watches a folder that no job reaches, so no status ends the wait.
         Dim silentDir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
-        Environment.SetEnvironmentVariable("RECEIPT_PRINTER_DIR", silentDir)
-        Try
-            Assert.Equal({"No response."}, PressPrint(""))
-        Finally
-            Environment.SetEnvironmentVariable("RECEIPT_PRINTER_DIR", deviceDir)
-        End Try
+        Assert.Equal({"No response."}, PressPrint("", silentDir))
         Assert.Equal({"CancelError"}, File.ReadAllLines(Path.Combine(silentDir, "device.log")))
         Directory.Delete(silentDir, True)
     End Sub
@@ -101,12 +99,7 @@ Public Class Form1Tests
     <Fact>
     Public Sub PrintWithoutStatusMonitorFailsAndSendsNoJob()
         Dim jobsBefore As String() = Jobs()
-        Environment.SetEnvironmentVariable("RECEIPT_PRINTER_DIR", Path.Combine(deviceDir, "missing"))
-        Try
-            Assert.Equal({"Failed to open printer status monitor."}, PressPrint(""))
-        Finally
-            Environment.SetEnvironmentVariable("RECEIPT_PRINTER_DIR", deviceDir)
-        End Try
+        Assert.Equal({"Failed to open printer status monitor."}, PressPrint("", Path.Combine(deviceDir, "missing")))
         Assert.Equal(jobsBefore, Jobs())
         Assert.Empty(DeviceLog())
     End Sub
