@@ -143,7 +143,7 @@ Public Class Form1
 
     End Sub
 
-    Private Sub pdPrint_Print(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles pdPrint.PrintPage
+    Private Sub pdPrint_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles pdPrint.PrintPage
 
         ' Heights are read after PageUnit is set to points, so they match the DrawString
         ' coordinates. GetHeight is rounded to a whole number here. For example, a height of 10.9
